@@ -795,7 +795,7 @@ ErrorHandler:
                     Case 25
                         CR_sSQLSaida &= " " & "INNER JOIN"
                 End Select
-                CR_sSQLSaida = CR_sSQLSaida & " " & TBSIMB(TBSIMB(iSaveTS).Link).NomeTab
+                CR_sSQLSaida = CR_sSQLSaida & " " & CR_sDBEsquema & TBSIMB(TBSIMB(iSaveTS).Link).NomeTab
                 CR_sSQLSaida = CR_sSQLSaida & " " & TBSIMB(TBSIMB(iSaveTS).Link).Alias
                 CR_sSQLSaida = CR_sSQLSaida & " " & "ON" & " " & TBSIMB(iSaveTS).JCond & ")"
                 iSaveTS = TBSIMB(iSaveTS).Link
