@@ -60,7 +60,7 @@ Inicio:
         'ignora Brancos.
         If cCar = Chr(32) Then GoTo Inicio
         'Ignora Controle.
-        If Asc(cCar) < 32 And (cCar <> vbCr Or cCar <> vbLf) Then
+        If Asc(cCar) < 32 And cCar <> vbCr Then
             GoTo Inicio
         End If
 
@@ -68,6 +68,7 @@ Inicio:
             Case vbCr
                 CR_iLinha += 1
                 cCar = CR_fsProximo()
+                If cCar <> vbLf Then CR_iPosTexto -= 1
                 GoTo Inicio
 
             ' A quoted constant ends at the next quote, a carriage return or the end of text.
@@ -249,6 +250,7 @@ ErrorHandler:
         ERRO.CodErro = Err.Number
         ERRO.MsgErro = Err.Description
         CR_fLexico = False
+        Exit Function
 CTEnum:
         TOKEN.Classe = 2
         TOKEN.Lexeme = cCar
@@ -471,13 +473,13 @@ MontaNum:
         Else
             ERRO.CodErro = 1
             Select Case pToken
-                ' Codes below 100 are reserved words and codes above 120 are symbols, which
+                ' Codes below 100 are reserved words and codes from 120 up are symbols, which
                 ' picks the table for the message.
                 Case CR_CAMPO, 100, CR_CTE, CR_POINTAST, 104, 105, CR_DATA
                     ERRO.MsgErro = "*** Sintaxe: era esperado um identificador"
                 Case Is < 100
                     ERRO.MsgErro = "*** Sintaxe: era esperado " & CR_vPalReservada(pToken).ident
-                Case Is > 120
+                Case Is >= 120
                     ERRO.MsgErro = "*** Sintaxe: era esperado " & CR_vTokens(pToken)
                 Case Else
                     ERRO.MsgErro = "*** Sintaxe: erro inesperado" & TOKEN.Lexeme
@@ -637,7 +639,8 @@ MontaNum:
                 Else
                     cCampo = TOKEN.Lexeme
                 End If
-                CR_sJCond &= cCampo
+                CR_sJCond &= cCampo & CR_sOrCampoNull
+                CR_sOrCampoNull = ""
             Case 241
                 If CR_iDbClasse = Constantes.ORACLE Then
                     CR_sJCond &= "(+)"

@@ -45,6 +45,7 @@ Public Class CRSQLTradutorTestes
     <InlineData("", 1, "*** Sintaxe: Comando ilegal:Fim do Fonte")>
     <InlineData("SELECT A.X FROM CLI A WHERE A.X = ;", 607, "Caracter inválido no fonte")>
     <InlineData("SELECT A.X FROM CLI A WHERE A.D = DATA 25/12", 22, "Constante Data inválida")>
+    <InlineData("SELECT A.X FROM CLI A WHERE A.X IN LIST 1", 1, "*** Sintaxe: era esperado (")>
     <InlineData("SELECT A.X FROM CLI A, PED A", 5, "*** Semantico: Aliás já existe")>
     Public Sub Traduz_Erro(ByVal pTexto As String, ByVal pCodErro As Integer, ByVal pMsgErro As String)
         Assert.Equal("", oTradutor.CR_fTraduz(pTexto, 3, ""))
@@ -54,12 +55,12 @@ Public Class CRSQLTradutorTestes
 
     ' Por classe: a marca de junção externa, UPPER (omitido no DAO), o nome de SUBSTRING e a data.
     <Theory>
-    <InlineData(0, " SELECT * FROM  CLI A LEFT JOIN PED B ON  A.ID=B.CID AND B.TIPO= 1 WHERE A.NOME = 'A' AND SUBSTRING ( A.NOME , 1 , 2 ) = 'B' AND A.D = #12/25/2026#")>
-    <InlineData(Constantes.INFORMIX, " SELECT * FROM  CLI A LEFT JOIN PED B ON  A.ID=B.CID AND (B.TIPO= 1 OR B.TIPO IS NULL) WHERE UPPER ( A.NOME ) = 'A' AND MID ( A.NOME , 1 , 2 ) = 'B' AND A.D = '12/25/2026'")>
-    <InlineData(Constantes.ORACLE, " SELECT * FROM  CLI A, PED B WHERE   A.ID=B.CID AND B.TIPO(+)= 1 AND UPPER ( A.NOME ) = 'A' AND SUBSTR ( A.NOME , 1 , 2 ) = 'B' AND A.D = TO_DATE('25/12/2026','DD/MM/YYYY')")>
-    <InlineData(3, " SELECT * FROM  CLI A LEFT JOIN PED B ON  A.ID=B.CID AND B.TIPO= 1 WHERE UPPER ( A.NOME ) = 'A' AND SUBSTRING ( A.NOME , 1 , 2 ) = 'B' AND A.D = '2026-12-25'")>
+    <InlineData(0, " SELECT * FROM  CLI A LEFT JOIN PED B ON  B.CID=A.ID AND B.TIPO= 1 WHERE A.NOME = 'A' AND SUBSTRING ( A.NOME , 1 , 2 ) = 'B' AND A.D = #12/25/2026#")>
+    <InlineData(Constantes.INFORMIX, " SELECT * FROM  CLI A LEFT JOIN PED B ON  (B.CID=A.ID OR B.CID IS NULL) AND (B.TIPO= 1 OR B.TIPO IS NULL) WHERE UPPER ( A.NOME ) = 'A' AND MID ( A.NOME , 1 , 2 ) = 'B' AND A.D = '12/25/2026'")>
+    <InlineData(Constantes.ORACLE, " SELECT * FROM  CLI A, PED B WHERE   B.CID(+)=A.ID AND B.TIPO(+)= 1 AND UPPER ( A.NOME ) = 'A' AND SUBSTR ( A.NOME , 1 , 2 ) = 'B' AND A.D = TO_DATE('25/12/2026','DD/MM/YYYY')")>
+    <InlineData(3, " SELECT * FROM  CLI A LEFT JOIN PED B ON  B.CID=A.ID AND B.TIPO= 1 WHERE UPPER ( A.NOME ) = 'A' AND SUBSTRING ( A.NOME , 1 , 2 ) = 'B' AND A.D = '2026-12-25'")>
     Public Sub Traduz_RegrasPorClasse(ByVal pDbClasse As Short, ByVal pEsperado As String)
-        Assert.Equal(pEsperado, oTradutor.CR_fTraduz("SELECT * FROM (CLI A LEFT JOIN PED B ON A.ID = B.CID AND B.TIPO NULL = INT 1) WHERE UPPER(A.NOME) = $A AND SUBSTRING(A.NOME, INT 1, INT 2) = $B AND A.D = DATA 25/12/2026", pDbClasse, ""))
+        Assert.Equal(pEsperado, oTradutor.CR_fTraduz("SELECT * FROM (CLI A LEFT JOIN PED B ON B.CID NULL = A.ID AND B.TIPO NULL = INT 1) WHERE UPPER(A.NOME) = $A AND SUBSTRING(A.NOME, INT 1, INT 2) = $B AND A.D = DATA 25/12/2026", pDbClasse, ""))
     End Sub
 
     ' Cada chamada parte do zero: nem as tabelas nem a pilha de uma chamada, mesmo interrompida
