@@ -42,7 +42,7 @@ Public Class CRSQLTradutorTestes
 
     <Theory>
     <InlineData("DROP TABLE CLI", 1, "*** Sintaxe: Comando ilegal:DROP")>
-    <InlineData("", 1, "*** Sintaxe: Comando ilegal:Fim do Fonte")>
+    <InlineData("DELETE FROM CLI WHERE ID = INT 7 )", 3, "*** Sintaxe: Comando ilegal:)")>
     <InlineData("SELECT A.X FROM CLI A WHERE A.X = ;", 607, "Caracter inválido no fonte")>
     <InlineData("SELECT A.X FROM CLI A WHERE A.D = DATA 25/12", 22, "Constante Data inválida")>
     <InlineData("SELECT A.X FROM CLI A WHERE A.X IN LIST 1", 1, "*** Sintaxe: era esperado (")>
