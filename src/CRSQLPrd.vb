@@ -10,15 +10,15 @@ Module CRSQLPrd
 
         Do
             PR_CONST2()
-            If TOKEN.Codigo <> 123 Then Exit Do
-            CR_sMatch(123, 2)
+            If TOKEN.Codigo <> CR_VRG Then Exit Do
+            CR_sMatch(CR_VRG, 2)
         Loop
 
     End Sub
 
     ''' <summary>
     ''' Parses one field comparison and recurses on 23 to chain more, so N conditions nest N calls.
-    ''' The chain must stop on 18 or 121, otherwise it raises.
+    ''' The chain must stop on 18 or CR_FP, otherwise it raises.
     ''' </summary>
     Public Sub PR_COND1()
 
@@ -34,9 +34,9 @@ Module CRSQLPrd
 
         If TOKEN.Codigo = 13 Then
             CR_sMatch(13, bt)
-            CR_sMatch(120, bt)          'abre paranteses
+            CR_sMatch(CR_AP, bt)          'abre paranteses
             CR_sMatch(TOKEN.Codigo, 21)         'campo
-            CR_sMatch(121, bt)         'fecha parenteses
+            CR_sMatch(CR_FP, bt)         'fecha parenteses
         Else
             CR_sMatch(TOKEN.Codigo, 21)         'campo
         End If
@@ -45,14 +45,14 @@ Module CRSQLPrd
             CR_sMatch(28, 22)
         End If
 
-        ' Only 132 is accepted as the comparison. Any other token raises "condição inválida".
-        If TOKEN.Codigo = 132 Then
-            CR_sMatch(132, 23)
-            ' A 101/102 right side may be followed by one 133 or 28, matched with action 241.
+        ' Only CR_EQ is accepted as the comparison. Any other token raises "condição inválida".
+        If TOKEN.Codigo = CR_EQ Then
+            CR_sMatch(CR_EQ, 23)
+            ' A 101/102 right side may be followed by one CR_ATPROC or 28, matched with action 241.
             ' Anything else must be a prefixed constant for PR_CONST1.
             If TOKEN.Codigo = 101 Or TOKEN.Codigo = 102 Then
                 CR_sMatch(TOKEN.Codigo, 24)
-                If TOKEN.Codigo = 133 Or TOKEN.Codigo = 28 Then
+                If TOKEN.Codigo = CR_ATPROC Or TOKEN.Codigo = 28 Then
                     CR_sMatch(TOKEN.Codigo, 241)
                 End If
             Else
@@ -69,7 +69,7 @@ Module CRSQLPrd
             PR_COND1()
         Else
             If TOKEN.Codigo = 18 Then Exit Sub
-            If TOKEN.Codigo = 121 Then Exit Sub
+            If TOKEN.Codigo = CR_FP Then Exit Sub
             ERRO.CodErro = 3
             ERRO.MsgErro = "*** Sintaxe: esperava cláusula WHERE ou OpLog AND"
             Err.Raise(5017)
@@ -129,8 +129,8 @@ Module CRSQLPrd
             CR_sMatch(105, 2)
         End If
 
-        If TOKEN.Codigo = 122 Then
-            CR_sMatch(122, 2)
+        If TOKEN.Codigo = CR_ASTER Then
+            CR_sMatch(CR_ASTER, 2)
         ElseIf TOKEN.Codigo = 21 Then
             CR_sMatch(21, 2)
             If TOKEN.Codigo = 101 Or _
@@ -147,7 +147,7 @@ Module CRSQLPrd
             PR_ARGSEL()
         End If
 
-        ' Only the PR_ARGSEL path checked for 7 beforehand. The 122 and 21 paths depend on this
+        ' Only the PR_ARGSEL path checked for 7 beforehand. The CR_ASTER and 21 paths depend on this
         ' match.
         CR_sMatch(7, 0)
         PR_FROM()
@@ -218,19 +218,19 @@ Module CRSQLPrd
     Public Sub PR_CMPSET()
         Do
             PR_CAMPO(2)
-            CR_sMatch(132, 2)                  'igual
+            CR_sMatch(CR_EQ, 2)                  'igual
             Select Case TOKEN.Codigo
 
-                ' 28 To 32 covers 28 through 32 inclusive. These and 133 to 136 go to PR_CONST2,
+                ' 28 To 32 covers 28 through 32 inclusive. These and CR_ATPROC to CR_DOLAR go to PR_CONST2,
                 ' and any other token must start a PR_EXPR.
                 Case 28 To 32, _
-                     133 To 136
+                     CR_ATPROC To CR_DOLAR
                     PR_CONST2()
                 Case Else
                     PR_EXPR()
             End Select
-            If TOKEN.Codigo <> 123 Then Exit Do
-            CR_sMatch(123, 2)
+            If TOKEN.Codigo <> CR_VRG Then Exit Do
+            CR_sMatch(CR_VRG, 2)
         Loop
 
     End Sub
@@ -250,23 +250,23 @@ Module CRSQLPrd
 
         ' The field list is optional, but the value list is required. Their lengths are not
         ' compared here.
-        If TOKEN.Codigo = 120 Then
-            CR_sMatch(120, 2)
+        If TOKEN.Codigo = CR_AP Then
+            CR_sMatch(CR_AP, 2)
             PR_LSTFLD()
-            CR_sMatch(121, 2)             'fecha parenteses
+            CR_sMatch(CR_FP, 2)             'fecha parenteses
         End If
 
         CR_sMatch(39, 2)                     'values
-        CR_sMatch(120, 2)
+        CR_sMatch(CR_AP, 2)
         PR_LSTVLR()
-        CR_sMatch(121, 2)
+        CR_sMatch(CR_FP, 2)
     End Sub
 
     Public Sub PR_LSTFLD()
         Do
             PR_CAMPO(2)
-            If TOKEN.Codigo <> 123 Then Exit Do
-            CR_sMatch(123, 2)
+            If TOKEN.Codigo <> CR_VRG Then Exit Do
+            CR_sMatch(CR_VRG, 2)
         Loop
     End Sub
 
@@ -278,8 +278,8 @@ Module CRSQLPrd
 
         Do
             PR_CONST2()
-            If TOKEN.Codigo <> 123 Then Exit Do
-            CR_sMatch(123, 2)
+            If TOKEN.Codigo <> CR_VRG Then Exit Do
+            CR_sMatch(CR_VRG, 2)
         Loop
     End Sub
 
@@ -313,23 +313,23 @@ Module CRSQLPrd
         Else
             Select Case TOKEN.Codigo
 
-                ' Cases 2, 3 and 4 require 6 and a 102 after the closing parenthesis. Only the 120
+                ' Cases 2, 3 and 4 require 6 and a 102 after the closing parenthesis. Only the CR_AP
                 ' form makes that pair optional.
                 Case 2, 3, 4
                     CR_sMatch(TOKEN.Codigo, 2)
-                    CR_sMatch(120, 2)
+                    CR_sMatch(CR_AP, 2)
                     PR_EXPR()
-                    CR_sMatch(121, 2)
+                    CR_sMatch(CR_FP, 2)
                     CR_sMatch(6, 2)
                     CR_sMatch(102, 2)
 
                 Case 5
                     CR_sMatch(5, 2)
-                    CR_sMatch(120, 2)
+                    CR_sMatch(CR_AP, 2)
 
-                    ' The argument is a single 122, 101 or 102 token, not an expression.
-                    If TOKEN.Codigo = 122 Then       'count(*)
-                        CR_sMatch(122, 2)
+                    ' The argument is a single CR_ASTER, 101 or 102 token, not an expression.
+                    If TOKEN.Codigo = CR_ASTER Then       'count(*)
+                        CR_sMatch(CR_ASTER, 2)
                     ElseIf TOKEN.Codigo = 101 _
                     Or TOKEN.Codigo = 102 Then
                         CR_sMatch(TOKEN.Codigo, 2)
@@ -338,14 +338,14 @@ Module CRSQLPrd
                         ERRO.MsgErro = "*** Sintaxe: argumento inválido:" + TOKEN.Lexeme
                         Err.Raise(5017)
                     End If
-                    CR_sMatch(121, 2)
+                    CR_sMatch(CR_FP, 2)
                     CR_sMatch(6, 2)
                     CR_sMatch(102, 2)
 
-                Case 120
-                    CR_sMatch(120, 2)
+                Case CR_AP
+                    CR_sMatch(CR_AP, 2)
                     PR_EXPR()
-                    CR_sMatch(121, 2)
+                    CR_sMatch(CR_FP, 2)
                     If TOKEN.Codigo = 6 Then
                         CR_sMatch(6, 2)
                         CR_sMatch(102, 2)
@@ -370,13 +370,13 @@ Module CRSQLPrd
 
     Public Sub PR_LSTCMP()
 
-        If TOKEN.Codigo = 123 Then
-            CR_sMatch(123, 2)
+        If TOKEN.Codigo = CR_VRG Then
+            CR_sMatch(CR_VRG, 2)
             PR_ARGSEL()
         Else
             Select Case TOKEN.Codigo
-                Case 122, 129, _
-                     130, 131
+                Case CR_ASTER, CR_MAIS, _
+                     CR_MENOS, CR_DIVIDIR
                     CR_sMatch(TOKEN.Codigo, 2)
                     PR_ARGSEL()
                 Case Else
@@ -395,7 +395,7 @@ Module CRSQLPrd
             Case 101, 102, 104, 105
                 CR_sMatch(TOKEN.Codigo, 2)
 
-            Case 29, 30, 134, 135
+            Case 29, 30, CR_CERQUILHA, CR_PORCENT
                 PR_CONST2()
 
             Case Else
@@ -404,10 +404,10 @@ Module CRSQLPrd
                 Err.Raise(5017)
         End Select
         Select Case TOKEN.Codigo
-            Case 122, _
-                    129, _
-                    130, _
-                    131
+            Case CR_ASTER, _
+                    CR_MAIS, _
+                    CR_MENOS, _
+                    CR_DIVIDIR
                 CR_sMatch(TOKEN.Codigo, 2)         'operador aritmetico
                 PR_FATOR()                              'fator
             Case Else
@@ -416,7 +416,7 @@ Module CRSQLPrd
     End Sub
 
     ''' <summary>
-    ''' After the operand, a 120 opens a parenthesized PR_EXPR, an operator recurses here, and
+    ''' After the operand, a CR_AP opens a parenthesized PR_EXPR, an operator recurses here, and
     ''' another operand token hands over to PR_EXPR.
     ''' </summary>
     Public Sub PR_FATOR()
@@ -425,7 +425,7 @@ Module CRSQLPrd
                 104, 105
                 CR_sMatch(TOKEN.Codigo, 2)
 
-            Case 29, 30, 134, 135
+            Case 29, 30, CR_CERQUILHA, CR_PORCENT
                 PR_CONST()
 
             Case Else
@@ -435,19 +435,19 @@ Module CRSQLPrd
                 Err.Raise(5017)
         End Select
         Select Case TOKEN.Codigo
-            Case 120
-                CR_sMatch(120, 2)
+            Case CR_AP
+                CR_sMatch(CR_AP, 2)
                 PR_EXPR()
-                CR_sMatch(121, 2)
-            Case 122, _
-                    129, _
-                    130, _
-                    131
+                CR_sMatch(CR_FP, 2)
+            Case CR_ASTER, _
+                    CR_MAIS, _
+                    CR_MENOS, _
+                    CR_DIVIDIR
                 CR_sMatch(TOKEN.Codigo, 2)
                 PR_FATOR()
             Case 101, 102, _
                     104, 105, _
-                    29, 30, 134, 135
+                    29, 30, CR_CERQUILHA, CR_PORCENT
                 PR_EXPR()
             Case Else
                 'nao faz nada
@@ -463,14 +463,14 @@ Module CRSQLPrd
         CR_sWCond = ""
 
         ' Each parenthesis level holds one PR_ALFA operand and exactly one PR_BETA join, so more
-        ' joins need nested parentheses. CR_sSemantica(15) runs only after the outer 121 is
+        ' joins need nested parentheses. CR_sSemantica(15) runs only after the outer CR_FP is
         ' matched.
-        If TOKEN.Codigo = 120 Then      'abre ( com relacao multipla
-            CR_sMatch(120, 0)
+        If TOKEN.Codigo = CR_AP Then      'abre ( com relacao multipla
+            CR_sMatch(CR_AP, 0)
             PR_ALFA()                                   'pode ser varios joins
             PR_BETA()                                   'serah precedido por
             '                                   ( ou por um nome de tabela
-            CR_sMatch(121, 14)   'fecha )
+            CR_sMatch(CR_FP, 14)   'fecha )
             If Not CR_sSemantica(15) Then
                 Err.Raise(5017)
             End If
@@ -501,8 +501,8 @@ Module CRSQLPrd
                 End If
             End If
 
-            If TOKEN.Codigo <> 123 Then Exit Do
-            CR_sMatch(123, 0)             'continua tabelas
+            If TOKEN.Codigo <> CR_VRG Then Exit Do
+            CR_sMatch(CR_VRG, 0)             'continua tabelas
         Loop
         If Not CR_sSemantica(7) Then   '1 tabela como from
             Err.Raise(5017)
@@ -510,7 +510,7 @@ Module CRSQLPrd
     End Sub
 
     ''' <summary>
-    ''' On any token other than 102 or 120 nothing is consumed, and PR_BETA then reports that token
+    ''' On any token other than 102 or CR_AP nothing is consumed, and PR_BETA then reports that token
     ''' as an invalid JOIN operator.
     ''' </summary>
     Public Sub PR_ALFA()
@@ -524,11 +524,11 @@ Module CRSQLPrd
                     Err.Raise(5017)
                 End If
             End If
-        ElseIf TOKEN.Codigo = 120 Then
-            CR_sMatch(120, 0)
+        ElseIf TOKEN.Codigo = CR_AP Then
+            CR_sMatch(CR_AP, 0)
             PR_ALFA()
             PR_BETA()
-            CR_sMatch(121, 14)
+            CR_sMatch(CR_FP, 14)
         End If
 
     End Sub
@@ -573,12 +573,12 @@ Module CRSQLPrd
         '<cond1> and <cond1> sem ( ) é válido.
         'funciona por decisao preditiva, visto que APENAS o OR dá
         'escopo ao <cond> enquanto que o AND dá escopo ao <cond1>
-        If TOKEN.Codigo = 120 Then
-            ' The parentheses hold a single PR_COND1 chain. That chain stops on 121, which is
+        If TOKEN.Codigo = CR_AP Then
+            ' The parentheses hold a single PR_COND1 chain. That chain stops on CR_FP, which is
             ' matched here.
-            CR_sMatch(120, 20)   '(
+            CR_sMatch(CR_AP, 20)   '(
             PR_COND1()
-            CR_sMatch(121, 20) ')
+            CR_sMatch(CR_FP, 20) ')
         ElseIf TOKEN.Codigo = 101 Or _
                TOKEN.Codigo = 102 Then
                 PR_COND1()
@@ -603,10 +603,10 @@ Module CRSQLPrd
         'detecta (<cond1>)
         '        op_pred_ect
         '        op_pred_ect (<cond1>)
-        If TOKEN.Codigo = 120 Then
-            CR_sMatch(120, 20)
+        If TOKEN.Codigo = CR_AP Then
+            CR_sMatch(CR_AP, 20)
             PR_CONDWHR()
-            CR_sMatch(121, 20)
+            CR_sMatch(CR_FP, 20)
         Else          '!! apenas uma das opcoes acima !!!
             ' If the left side is none of 13, 101 or 102, nothing is matched and the token goes
             ' straight to the operator checks.
@@ -618,9 +618,9 @@ Module CRSQLPrd
                     bt = 20
                 End If
                 CR_sMatch(13, bt)
-                CR_sMatch(120, bt)          '(
+                CR_sMatch(CR_AP, bt)          '(
                 PR_CAMPO(20)
-                CR_sMatch(121, bt)          ')
+                CR_sMatch(CR_FP, bt)          ')
             ElseIf TOKEN.Codigo = 101 Or _
              TOKEN.Codigo = 102 Then
                 CR_sMatch(TOKEN.Codigo, 20)
@@ -635,7 +635,7 @@ Module CRSQLPrd
 
             ElseIf TOKEN.Codigo = 40 Then
                 CR_sMatch(40, 20)
-                CR_sMatch(136, 0)
+                CR_sMatch(CR_DOLAR, 0)
                 CR_sMatch(102, 28)
 
             Else
@@ -645,7 +645,7 @@ Module CRSQLPrd
                 End If
 
                 Select Case TOKEN.Codigo
-                    Case 124, 125, 126, 127, 128, 132
+                    Case CR_GT, CR_LS, CR_GTEQ, CR_LSEQ, CR_DIFER, CR_EQ
                         'operador predicado puro
                         CR_sMatch(TOKEN.Codigo, 20)
                         PR_IDENT()
@@ -662,11 +662,11 @@ Module CRSQLPrd
                         ' SELECT.
                         If TOKEN.Codigo = 41 Then
                             CR_sMatch(41, 0)
-                            CR_sMatch(120, 20)
+                            CR_sMatch(CR_AP, 20)
                             PR_LSTCST()                             'lista constte
-                            CR_sMatch(121, 20)
+                            CR_sMatch(CR_FP, 20)
                         Else
-                            CR_sMatch(120, 20)
+                            CR_sMatch(CR_AP, 20)
                             ' The outer CR_sJCond is saved and cleared so that the subquery starts
                             ' from an empty value. It is popped back before the closing
                             ' parenthesis, so the push and the pop must stay paired around
@@ -676,21 +676,21 @@ Module CRSQLPrd
                             PR_SELECT()
                             'recupera sJcond
                             CR_sJCond = CType(CR_fPop(), String)      'desempilha
-                            CR_sMatch(121, 20)
+                            CR_sMatch(CR_FP, 20)
                         End If
 
                     Case 42
                         CR_sMatch(42, 35)
-                        CR_sMatch(120, 20)
+                        CR_sMatch(CR_AP, 20)
                         PR_CONDWHR()
                         PR_CONST()
                         PR_CONDWHR()
                         PR_CONST()
-                        CR_sMatch(121, 20)
+                        CR_sMatch(CR_FP, 20)
                         PR_CONDWHR()
 
-                    Case 123
-                        CR_sMatch(123, 20)
+                    Case CR_VRG
+                        CR_sMatch(CR_VRG, 20)
 
                     Case Else
                         ERRO.CodErro = 3
@@ -719,9 +719,9 @@ Module CRSQLPrd
                 bt = 20
             End If
             CR_sMatch(13, bt)
-            CR_sMatch(120, bt)          '(
+            CR_sMatch(CR_AP, bt)          '(
             PR_CAMPO(20)
-            CR_sMatch(121, bt)          ')
+            CR_sMatch(CR_FP, bt)          ')
             'no where pode ter parenteses redundantes. (campo)=2
             'como o motor nao aceita, como campo só pode ser ident,
             'descarta-se esses parenteses assim que primeiro identificador
@@ -729,11 +729,11 @@ Module CRSQLPrd
 
         ElseIf TOKEN.Codigo = 101 Or _
             TOKEN.Codigo = 102 Then
-            ' A 133 right after the field is matched with action 21. Any token other than 13, 101
+            ' A CR_ATPROC right after the field is matched with action 21. Any token other than 13, 101
             ' or 102 must be a constant for PR_CONST.
             CR_sMatch(TOKEN.Codigo, 20)            'campo
-            If TOKEN.Codigo = 133 Then
-                CR_sMatch(133, 21)
+            If TOKEN.Codigo = CR_ATPROC Then
+                CR_sMatch(CR_ATPROC, 21)
             End If
         Else
             PR_CONST()
@@ -749,11 +749,11 @@ Module CRSQLPrd
         Select Case TOKEN.Codigo
             Case 28
                 CR_sMatch(28, 17)
-            Case 29, 134
+            Case 29, CR_CERQUILHA
                 If TOKEN.Codigo = 29 Then
                     CR_sMatch(29, 0)
                 Else
-                    CR_sMatch(134, 0)
+                    CR_sMatch(CR_CERQUILHA, 0)
                 End If
                 If TOKEN.Codigo = 104 Then
                     CR_sMatch(104, 25)
@@ -761,27 +761,27 @@ Module CRSQLPrd
                     CR_sMatch(105, 20)
                 End If
 
-            Case 30, 135
+            Case 30, CR_PORCENT
                 If TOKEN.Codigo = 30 Then
                     CR_sMatch(30, 0)
                 Else
-                    CR_sMatch(135, 0)
+                    CR_sMatch(CR_PORCENT, 0)
                 End If
                 CR_sMatch(105, 20)
 
-            Case 31, 133
+            Case 31, CR_ATPROC
                 If TOKEN.Codigo = 31 Then
                     CR_sMatch(31, 0)
                 Else
-                    CR_sMatch(133, 0)
+                    CR_sMatch(CR_ATPROC, 0)
                 End If
                 CR_sMatch(106, 26)
 
-            Case 32, 136
+            Case 32, CR_DOLAR
                 If TOKEN.Codigo = 32 Then
                     CR_sMatch(32, 0)
                 Else
-                    CR_sMatch(136, 0)
+                    CR_sMatch(CR_DOLAR, 0)
                 End If
                 ' A 105 after this prefix is relabelled 102 before matching, so both codes reach
                 ' action 27 as a 102.
@@ -807,35 +807,35 @@ Module CRSQLPrd
 
         Select Case TOKEN.Codigo
 
-            Case 29, 134
+            Case 29, CR_CERQUILHA
                 If TOKEN.Codigo = 29 Then
                     CR_sMatch(29, 0)
                 Else
-                    CR_sMatch(134, 0)
+                    CR_sMatch(CR_CERQUILHA, 0)
                 End If
                 CR_sMatch(104, 243)
 
-            Case 30, 135
+            Case 30, CR_PORCENT
                 If TOKEN.Codigo = 30 Then
                     CR_sMatch(30, 0)
                 Else
-                    CR_sMatch(135, 0)
+                    CR_sMatch(CR_PORCENT, 0)
                 End If
                 CR_sMatch(105, 243)
 
-            Case 31, 133
+            Case 31, CR_ATPROC
                 If TOKEN.Codigo = 31 Then
                     CR_sMatch(31, 0)
                 Else
-                    CR_sMatch(133, 0)
+                    CR_sMatch(CR_ATPROC, 0)
                 End If
                 CR_sMatch(106, 243)
 
-            Case 32, 136
+            Case 32, CR_DOLAR
                 If TOKEN.Codigo = 32 Then
                     CR_sMatch(32, 0)
                 Else
-                    CR_sMatch(136, 0)
+                    CR_sMatch(CR_DOLAR, 0)
                 End If
                 If TOKEN.Codigo = 105 Then
                     TOKEN.Codigo = 102
@@ -858,11 +858,11 @@ Module CRSQLPrd
             Case 28
                 CR_sMatch(28, 17)
 
-            Case 29, 134
+            Case 29, CR_CERQUILHA
                 If TOKEN.Codigo = 29 Then
                     CR_sMatch(29, 0)
                 Else
-                    CR_sMatch(134, 0)
+                    CR_sMatch(CR_CERQUILHA, 0)
                 End If
                 ' A 105 after this prefix is accepted here as a 104, so both reach action 32.
                 ' PR_CONST instead matches 104 and 105 with different actions (25 and 20).
@@ -871,55 +871,55 @@ Module CRSQLPrd
                 End If
                 CR_sMatch(104, 32)
 
-            Case 30, 135
+            Case 30, CR_PORCENT
                 If TOKEN.Codigo = 30 Then
                     CR_sMatch(30, 0)
                 Else
-                    CR_sMatch(135, 0)
+                    CR_sMatch(CR_PORCENT, 0)
                 End If
 
                 CR_sMatch(105, 32)
 
-            Case 31, 133
+            Case 31, CR_ATPROC
                 If TOKEN.Codigo = 31 Then
                     CR_sMatch(31, 0)
                 Else
-                    CR_sMatch(133, 0)
+                    CR_sMatch(CR_ATPROC, 0)
                 End If
 
                 ' A prefix followed directly by a comma has no value of its own. The token is
                 ' relabelled 106 with an empty lexeme only while CR_sSemantica(32) runs, and the
                 ' comma itself is not consumed.
-                If TOKEN.Codigo = 123 Then
+                If TOKEN.Codigo = CR_VRG Then
                     'converte campo em valor
                     TOKEN.Codigo = 106
                     TOKEN.Lexeme = ""
                     CR_sSemantica(32)      'gera a data automatico agora.
-                    ' Restoring code 123 and lexeme "," lets the caller's list loop still see the
+                    ' Restoring code CR_VRG and lexeme "," lets the caller's list loop still see the
                     ' separator. Without it a 106 token would be left in the stream. Only a comma
                     ' triggers this path; before any other token a 106 value must follow.
-                    TOKEN.Codigo = 123         'recoloca as coisas no seu lugar
+                    TOKEN.Codigo = CR_VRG         'recoloca as coisas no seu lugar
                     TOKEN.Lexeme = ","
                 Else
                     CR_sMatch(106, 32)
                 End If
 
 
-            Case 32, 136
+            Case 32, CR_DOLAR
                 If TOKEN.Codigo = 32 Then
                     CR_sMatch(32, 0)
                 Else
-                    CR_sMatch(136, 0)
+                    CR_sMatch(CR_DOLAR, 0)
                 End If
 
-                ' This is the same handling as the 31/133 branch, except that the token is set to
+                ' This is the same handling as the 31/CR_ATPROC branch, except that the token is set to
                 ' 102 during CR_sSemantica(32).
-                If TOKEN.Codigo = 123 Then
+                If TOKEN.Codigo = CR_VRG Then
                     'converte campo em valor
                     TOKEN.Codigo = 102
                     TOKEN.Lexeme = ""
                     CR_sSemantica(32)      'apanha automatico
-                    TOKEN.Codigo = 123
+                    TOKEN.Codigo = CR_VRG
                     TOKEN.Lexeme = ","
                 Else
                     If TOKEN.Codigo = 105 Then
@@ -956,8 +956,8 @@ Module CRSQLPrd
                 ERRO.MsgErro = "*** Sintaxe: ordenação deve ser por campo: " + TOKEN.Lexeme
                 Err.Raise(5017)
             End If
-            If TOKEN.Codigo <> 123 Then Exit Do
-            CR_sMatch(123, 2)
+            If TOKEN.Codigo <> CR_VRG Then Exit Do
+            CR_sMatch(CR_VRG, 2)
         Loop
     End Sub
 
@@ -973,8 +973,8 @@ Module CRSQLPrd
                 ERRO.MsgErro = "*** Sintaxe: grupamento deve ser por campo: " + TOKEN.Lexeme
                 Err.Raise(5017)
             End If
-            If TOKEN.Codigo <> 123 Then Exit Do
-            CR_sMatch(123, 2)
+            If TOKEN.Codigo <> CR_VRG Then Exit Do
+            CR_sMatch(CR_VRG, 2)
         Loop
     End Sub
 
