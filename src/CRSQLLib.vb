@@ -493,7 +493,7 @@ MontaNum:
     ''' to CR_sJCond while a join is open, and share state through the stack.
     ''' </summary>
     Public Function CR_sSemantica(ByVal pRS As Short) As Boolean
-        Dim iTab As Short, iTab1 As Short, iLigaJoin As Short
+        Dim iTab As Short, iTpJoin As Short, iLigaJoin As Short
         Dim cVirg As String = "", cCampo As String = ""
 
         On Error GoTo ErrorHandler
@@ -575,9 +575,9 @@ MontaNum:
                 ' left entry keeps the join, and the right index is pushed again so a further
                 ' JOIN chains from it.
                 iTab = CShort(CR_fPop())
-                iTab1 = CShort(CR_fPop())
+                iTpJoin = CShort(CR_fPop())
                 iLigaJoin = CShort(CR_fPop())
-                TBSIMB(iLigaJoin).TpJoin = iTab1
+                TBSIMB(iLigaJoin).TpJoin = iTpJoin
                 TBSIMB(iLigaJoin).JCond = CR_sJCond
                 TBSIMB(iLigaJoin).Link = iTab
                 CR_fPush(iTab)
@@ -755,21 +755,21 @@ ErrorHandler:
     ''' conditions into WHERE, joined with AND. The others build nested JOIN ... ON clauses.
     ''' </summary>
     Public Sub CR_sMontaFromClause()
-        Dim iSaveTS As Short, iLinks As Short, CInd As String, cAnd As String
+        Dim iSaveTS As Short, iLinks As Short, cAnd As String, cVirg As String
 
         CR_sWCond = ""
         CR_sSQLSaida &= " FROM "
         If CR_iDbClasse = Constantes.ORACLE Then
-            CInd = ""
             cAnd = ""
+            cVirg = ""
             For iSaveTS = 0 To VB6ArrayMethods.UBound6(TBSIMB, 1)
-                CR_sSQLSaida = CR_sSQLSaida & cAnd & " " & CR_sDBEsquema
+                CR_sSQLSaida = CR_sSQLSaida & cVirg & " " & CR_sDBEsquema
                 CR_sSQLSaida &= TBSIMB(iSaveTS).NomeTab
                 CR_sSQLSaida = CR_sSQLSaida & " " & TBSIMB(iSaveTS).Alias
-                cAnd = ","
+                cVirg = ","
                 If Not TBSIMB(iSaveTS).JCond = "" Then
-                    CR_sWCond &= " " & CInd & TBSIMB(iSaveTS).JCond
-                    CInd = "AND "
+                    CR_sWCond &= " " & cAnd & TBSIMB(iSaveTS).JCond
+                    cAnd = "AND "
                 End If
             Next
             If CR_sWCond <> "" Then
