@@ -33,8 +33,7 @@ Friend Module CRSQLLib
     ''' </summary>
     Public Function CR_fLexico() As Boolean
         Dim tpDec As New Stack(Of Integer)
-        Dim cCar As String = "", cCar2 As String = ""
-        Dim nAux As Integer
+        Dim cCar As String = ""
 
         On Error GoTo ErrorHandler
 
@@ -278,10 +277,9 @@ CTEnum:
         ' the comma come out as a separator.
         If cCar = "," Then
             '12,30 para usar como valores disponíveis: 12,3 0, => 0 Centavos
-            cCar2 = ","
             cCar = CR_fsProximo()
             If CR_fDigito(cCar) Then
-                TOKEN.Lexeme &= cCar2
+                TOKEN.Lexeme &= ","
                 TOKEN.Lexeme &= cCar
                 GoTo Num2
             Else
@@ -338,7 +336,7 @@ Data:
 MontaNum:
         ' Every path into the number scan must have pushed once onto tpDec.
         If tpDec.Count = 0 Then Err.Raise(3)
-        nAux = tpDec.Pop
+        tpDec.Pop()
         Exit Function
     End Function
 
@@ -582,7 +580,7 @@ MontaNum:
                 TBSIMB(iLigaJoin).Link = iTab
                 CR_fPush(iTab)
             Case 15
-                iTab = CShort(CR_fPop())
+                CR_fPop()
                 CR_fJoin = False
                 CR_sMontaFromClause()
 
