@@ -169,10 +169,6 @@ Module CRSQLPrd
         End If
 
         CR_iEscopo = CR_iEscopo - 1
-
-        Select Case TOKEN.Codigo
-
-        End Select
     End Sub
 
     Public Sub PR_DELETE()
@@ -744,7 +740,7 @@ Module CRSQLPrd
     ''' Each case accepts either of two prefix codes. The inner If only chooses which one to match;
     ''' the value that follows is the same for both.
     ''' </summary>
-    Public Sub PR_CONST()                                'ok
+    Public Sub PR_CONST()
 
         Select Case TOKEN.Codigo
             Case 28
@@ -851,7 +847,7 @@ Module CRSQLPrd
 
     End Sub
 
-    Public Sub PR_CONST2()                                'ok
+    Public Sub PR_CONST2()
 
         Select Case TOKEN.Codigo
 
@@ -941,7 +937,7 @@ Module CRSQLPrd
     ''' This needs at least one field, and a 19 or 20 after a field is optional.
     ''' </summary>
     Public Sub PR_CMPORD()
-        'order by ok
+        'order by
 
         Do
             If TOKEN.Codigo = 101 Or _
@@ -962,7 +958,7 @@ Module CRSQLPrd
     End Sub
 
     Public Sub PR_CMPGRP()
-        'group by  ok
+        'group by
 
         Do
             If TOKEN.Codigo = 101 Or _
